@@ -12,7 +12,7 @@ Public Class CDBUtil
 
     Public Sub New()
         ConnectionString = "Port=3307;Pooling=True;Use Compression=True;Allow Batch=True;Connect Timeout=100000;UID=POSAdmin;PASSWORD=<password>;SERVER=" + ConfigurationSettings.AppSettings("DBServer2") + ";DATABASE=" + ConfigurationSettings.AppSettings("DBName")
-        ConnectionStringRemote = "Driver=MySQL MySql 3.51 Driver;UID=POSAdmin;PASSWORD=<password>;SERVER=192.168.0.1;DATABASE=POS"
+        ConnectionStringRemote = "UID=POSAdmin;PASSWORD=<password>;SERVER=192.168.0.1;DATABASE=POS"
     End Sub
 
     Public Property ConnectionString() As String
@@ -83,7 +83,7 @@ Public Class CDBUtil
         If CnnString = "" Then
             cnn = New MySqlConnection(Me.ConnectionStringRemote)
         Else
-            Dim strConnection As String = "DRIVER=MySQL MySql 3.51 Driver;SERVER=" + CnnString + ";DATABASE=" + DBName + ";UID=" + UID + ";PASSWORD=" + Password + ";"
+            Dim strConnection As String = "SERVER=" + CnnString + ";DATABASE=" + DBName + ";UID=" + UID + ";PASSWORD=" + Password + ";"
             cnn = New MySqlConnection(strConnection)
         End If
         cnn.Open()

@@ -67,7 +67,7 @@ Public Class DBInfo
 
                 ElseIf rs_TBLInfo.Item("Type").IndexOf("tinyint(1)") >= 0 Then
 
-                    If Request.Form(objItemVal) = "on" Or Request.Form(objItemVal) = "True" Or Request.Form(objItemVal) = 1 Then
+                    If Request.Form(objItemVal) = "on" OrElse Request.Form(objItemVal) = "True" OrElse Request.Form(objItemVal) = 1 Then
                         objItemVal_Str = "1"
                     Else
                         objItemVal_Str = "0"

@@ -1,0 +1,29 @@
+' The tests share one database: they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' The caller's web request, as the save jobs read it late-bound: Request.Form(key).
+Public Class FormRequest
+    Public Form As New Specialized.NameValueCollection
+
+    Sub New(ParamArray pairs() As String)
+        For i = 0 To pairs.Length - 1 Step 2
+            Form(pairs(i)) = pairs(i + 1)
+        Next
+    End Sub
+End Class
+
+' Each test opens the configured connection, as the callers do, and closes it when done.
+Public MustInherit Class DBTest
+    Implements IDisposable
+    Protected db As New CDBUtil
+    Protected cnn As MySqlConnection = db.EstablishConnection()
+
+    ' The values of one column of a query, joined with commas.
+    Protected Function Col(dt As DataTable, column As String) As String
+        Return String.Join(",", dt.AsEnumerable().Select(Function(r) r(column).ToString()))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        db.CloseConnection(cnn)
+    End Sub
+End Class
