@@ -1,10 +1,5 @@
 Public Class CDBUtilTests
-    Inherits DBTest
-
-    Sub New()
-        db.sqlExecute("DROP TABLE IF EXISTS FormTest; CREATE TABLE FormTest (ID int PRIMARY KEY, Name varchar(50) NOT NULL, Note text, Qty int, Price decimal(18,2), Active tinyint(1), Since datetime, Deleted int DEFAULT 0);" &
-                      "INSERT INTO FormTest (ID, Name) VALUES (1, 'Tea'), (2, 'Rice'), (3, 'Milk')", cnn)
-    End Sub
+    Inherits FormTableTest
 
     Private Function Database(c As MySqlConnection) As String
         Return db.List("SELECT DATABASE() AS Db", c).Rows(0)("Db")

@@ -27,3 +27,13 @@ Public MustInherit Class DBTest
         db.CloseConnection(cnn)
     End Sub
 End Class
+
+' A table of the tests' own, with a column of each kind that the save jobs handle.
+Public MustInherit Class FormTableTest
+    Inherits DBTest
+
+    Sub New()
+        db.sqlExecute("DROP TABLE IF EXISTS FormTest; CREATE TABLE FormTest (ID int PRIMARY KEY, Name varchar(50) NOT NULL, Note text, Qty int, Price decimal(18,2), Active tinyint(1), Since datetime, Deleted int DEFAULT 0);" &
+                      "INSERT INTO FormTest (ID, Name) VALUES (1, 'Tea'), (2, 'Rice'), (3, 'Milk')", cnn)
+    End Sub
+End Class
