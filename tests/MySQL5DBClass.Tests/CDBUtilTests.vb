@@ -6,16 +6,18 @@ Public Class CDBUtilTests
     End Function
 
     <Fact>
-    Sub EstablishConnectionOpensTheConfiguredNamedAndOwnUserConnections()
+    Sub EstablishConnectionOpensTheConfiguredAndNamedConnections()
         Assert.Equal("promise", Database(cnn))
         Assert.Equal("promise", Database(db.EstablishConnection("localhost")))
         Assert.Equal("promise", Database(db.EstablishConnection("127.0.0.1", "promise")))
-        Assert.Equal("promise", Database(db.EstablishConnection("127.0.0.1", "promise", "POSAdmin", "<password>")))
     End Sub
 
     <Fact>
-    Sub EstablishConnectionWithNoServerOpensTheRemoteConnection()
-        db.ConnectionStringRemote = "SERVER=127.0.0.1;PORT=3307;DATABASE=promise;UID=POSAdmin;PASSWORD=<password>"
+    Sub EstablishConnectionWithOwnUserOrTheRemoteString()
+        Assert.Equal("promise", Database(db.EstablishConnection("127.0.0.1", "promise", "POSAdmin", "<password>")))
+        ' The code's remote string, pointed at this machine.
+        Dim remote As New MySqlConnectionStringBuilder(db.ConnectionStringRemote) With {.Server = "127.0.0.1", .Port = 3307, .Database = "promise"}
+        db.ConnectionStringRemote = remote.ConnectionString
         Assert.Equal("promise", Database(db.EstablishConnection("")))
     End Sub
 
