@@ -50,17 +50,12 @@ Public Class CDBUtilTests
     End Sub
 
     <Fact>
-    Sub AddUpdateTableAddsOnKeyZeroAndUpdatesOtherwise()
+    Sub AddUpdateTableAddsOnKeyZeroAndAddUpdatePrinterOnKeyMinusOne()
         Assert.Equal("Success", db.AddUpdateTable(New FormRequest("ID", "0", "Name", "Salt"), {"", ""}, "FormTest", "ID", cnn))
         Assert.Equal("Success", db.AddUpdateTable(New FormRequest("ID", "2", "Name", "Brown Rice"), {"Deleted=0", ""}, "FormTest", "ID", cnn))
-        Assert.Equal("Tea,Brown Rice,Milk,Salt", Col(db.List("SELECT Name FROM FormTest ORDER BY ID", cnn), "Name"))
-    End Sub
-
-    <Fact>
-    Sub AddUpdatePrinterAddsOnKeyMinusOne()
         Assert.Equal("Success", db.AddUpdatePrinter(New FormRequest("ID", "-1", "Name", "Printer"), {"", ""}, "FormTest", "ID", cnn))
         Assert.Equal("Success", db.AddUpdatePrinter(New FormRequest("ID", "1", "Name", "Green Tea"), {"", ""}, "FormTest", "ID", cnn))
-        Assert.Equal("Green Tea,Rice,Milk,Printer", Col(db.List("SELECT Name FROM FormTest ORDER BY ID", cnn), "Name"))
+        Assert.Equal("Green Tea,Brown Rice,Milk,Salt,Printer", Col(db.List("SELECT Name FROM FormTest ORDER BY ID", cnn), "Name"))
     End Sub
 
     <Fact>

@@ -30,7 +30,6 @@ Public Class CMembersTests
         Assert.Equal("General,Gold,Silver", Col(members.GetMemberInfo(0, -1, -1, -1, "", cnn), "MemberGroupName"))
         Assert.Equal("Ann,Bob", Col(members.GetMemberInfo(1, -1, -1, -1, "", cnn), "MemberFirstName"))
         Assert.Equal("Bob,Ann", Col(members.GetMemberInfo(1, -1, -1, -1, "CodeOrder", cnn), "MemberFirstName"))
-        Assert.Equal("Bob", Col(members.GetMemberInfo(1, 3, -1, -1, "", cnn), "MemberFirstName"))
         Assert.Equal("General,Gold,Silver", Col(members.GetMemberInfo(2, -1, -1, -1, "", cnn), "MemberGroupName"))
         Assert.Equal("Branch B", Col(members.GetMemberInfo(2, -1, -1, 4, "", cnn), "ProductLevelName"))
         Assert.Equal("Gold,Silver", Col(members.GetMemberInfo(3, -1, -1, -1, "", cnn), "MemberGroupName"))

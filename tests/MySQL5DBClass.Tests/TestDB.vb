@@ -18,7 +18,7 @@ Public MustInherit Class DBTest
     Protected db As New CDBUtil
     Protected cnn As MySqlConnection = db.EstablishConnection()
 
-    ' The values of one column of a query, joined with commas.
+    ' The values of one column of a table, joined with commas.
     Protected Function Col(dt As DataTable, column As String) As String
         Return String.Join(",", dt.AsEnumerable().Select(Function(r) r(column).ToString()))
     End Function
