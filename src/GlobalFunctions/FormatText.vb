@@ -161,7 +161,7 @@ Public Class FormatText
                 End If
                 'add <td> end </td>
                 StringBuilder = StringBuilder & "<td class=""text"" width=""" & iTdPercent.ToString & "%"">"
-                StringBuilder = StringBuilder + (("<input type=""Checkbox"" name=""" & FormName & """ value=""" & dtTable.Rows(i)(IDKey).ToString & """ " & CheckSelected & ">") + dtTable.Rows(i)(NameKey) + "</td>")
+                StringBuilder = StringBuilder + (("<input type=""Checkbox"" name=""" & FormName & """ value=""" & System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(IDKey).ToString) & """ " & CheckSelected & ">") + System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(NameKey).ToString) + "</td>")
 
                 If i Mod NumCol = (NumCol - 1) Then
                     StringBuilder = StringBuilder & "</tr>"

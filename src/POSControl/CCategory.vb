@@ -64,7 +64,7 @@ Public Class CCategory
     End Function
     Public Function GetAllShopData(ByVal objCnn As MySqlConnection) As DataTable
         Dim SqlStr As String = ""
-        Dim strSQL As String = "SELECT 0 As ProductLevelID,'00' As ProductLevelCode,'-- All Shops --' As ProductLevelName,-1 As ProductLevelOrder UNION (SELECT ProductLevelID,ProductLevelCode,ProductLevelName,ProductLevelOrder FROM ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1  ORDER BY ProductLevelOrder,ProductLevelName)"
+        Dim strSQL As String = "SELECT 0 As ProductLevelID,'00' As ProductLevelCode,'-- All Shops --' As ProductLevelName,-1 As ProductLevelOrder UNION (SELECT ProductLevelID,ProductLevelCode,ProductLevelName,ProductLevelOrder FROM ProductLevel WHERE Deleted=0 AND IsShop=1 AND ProductLevelID > 1) ORDER BY ProductLevelOrder,ProductLevelName"
         Return objDB.List(strSQL, objCnn)
     End Function
     Public Function GetDocType(ByVal Type As Integer, ByVal ComputerID As Integer, ByVal DocumentTypeID As String, ByVal LangID As Integer, ByVal objCnn As MySqlConnection) As DataTable
@@ -222,8 +222,8 @@ Public Class CCategory
         strSQL = "SELECT b.ProductGroupCode,count(*) FROM ProductLevel a LEFT OUTER JOIN ProductGroup b ON a.ProductLevelID=b.ProductLevelID WHERE a.Deleted=0 AND b.Deleted=0 " & SqlStr & " GROUP BY b.ProductGroupCode"
         dtSource = objDB.List(strSQL, objCnn)
         TmpStr = Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & Now.Hour.ToString & Now.Minute.ToString & Now.Second.ToString & Now.Millisecond.ToString
-        objDB.sqlExecute("DROP TABLE IF EXISTS DummyGroup" & TmpStr, objCnn)
-        objDB.sqlExecute("create table DummyGroup" & TmpStr & " (ProductGroupCode varchar(50), ProductGroupName varchar(100), Ordering int)", objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyGroup" & TmpStr, objCnn)
+        objDB.sqlExecute("create temporary table DummyGroup" & TmpStr & " (ProductGroupCode varchar(50), ProductGroupName varchar(100), Ordering int)", objCnn)
         For i = 0 To dtSource.Rows.Count - 1
             dtData = objDB.List("select * from ProductGroup where ProductGroupCode='" & Replace(Replace(dtSource.Rows(i)("ProductGroupCode"), "\", "\\"), "'", "''") & "' AND Deleted=0 order by ProductGroupID,ProductGroupOrdering", objCnn)
             If dtData.Rows.Count > 0 Then
@@ -231,7 +231,7 @@ Public Class CCategory
             End If
         Next
         dtData = objDB.List("select * from DummyGroup" & TmpStr & " order by Ordering", objCnn)
-        objDB.sqlExecute("DROP TABLE IF EXISTS DummyGroup" & TmpStr, objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyGroup" & TmpStr, objCnn)
         Return dtData
     End Function
     Public Function GetProductDeptCode(ByVal ProductLevelID As Integer, ByVal ProductGroupCode As String, ByVal ProductDeptCode As String, ByVal objCnn As MySqlConnection) As DataTable
@@ -252,8 +252,8 @@ Public Class CCategory
         strSQL = "SELECT c.ProductDeptCode,count(*) FROM ProductLevel a LEFT OUTER JOIN ProductGroup b ON a.ProductLevelID=b.ProductLevelID LEFT OUTER JOIN ProductDept c ON b.ProductGroupID=c.ProductGroupID WHERE a.Deleted=0 AND b.Deleted=0 AND c.Deleted=0 " & SqlStr & " GROUP BY c.ProductDeptCode"
         dtSource = objDB.List(strSQL, objCnn)
         TmpStr = Now.Year.ToString & Now.Month.ToString & Now.Day.ToString & Now.Hour.ToString & Now.Minute.ToString & Now.Second.ToString & Now.Millisecond.ToString
-        objDB.sqlExecute("DROP TABLE IF EXISTS DummyDept" & TmpStr, objCnn)
-        objDB.sqlExecute("create table DummyDept" & TmpStr & " (ProductDeptCode varchar(50), ProductDeptName varchar(100), Ordering int)", objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyDept" & TmpStr, objCnn)
+        objDB.sqlExecute("create temporary table DummyDept" & TmpStr & " (ProductDeptCode varchar(50), ProductDeptName varchar(100), Ordering int)", objCnn)
         For i = 0 To dtSource.Rows.Count - 1
             dtData = objDB.List("select * from ProductDept where ProductDeptCode='" & Replace(Replace(dtSource.Rows(i)("ProductDeptCode"), "\", "\\"), "'", "''") & "' AND Deleted=0 order by ProductDeptID,ProductDeptOrdering", objCnn)
             If dtData.Rows.Count > 0 Then
@@ -261,7 +261,7 @@ Public Class CCategory
             End If
         Next
         dtData = objDB.List("select * from DummyDept" & TmpStr & " order by Ordering", objCnn)
-        objDB.sqlExecute("DROP TABLE IF EXISTS DummyDept" & TmpStr, objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyDept" & TmpStr, objCnn)
         Return dtData
     End Function
 End Class

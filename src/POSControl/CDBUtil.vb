@@ -163,7 +163,7 @@ Public Class CDBUtil
             sqlExecute(SqlStmt, objCnn, objLTrans)
             objLTrans.Commit()
         Catch exp As Exception
-            objLTrans.Rollback()
+            If Not objLTrans Is Nothing Then objLTrans.Rollback()
             Return SqlStmt
         End Try
         Return "Success"
@@ -184,7 +184,7 @@ Public Class CDBUtil
             sqlExecute(SqlStmt, objCnn, objLTrans)
             objLTrans.Commit()
         Catch exp As Exception
-            objLTrans.Rollback()
+            If Not objLTrans Is Nothing Then objLTrans.Rollback()
             Return SqlStmt
         End Try
         Return "Success"

@@ -7,7 +7,7 @@ Public Class CPreferences
     Dim GlobalFunction As New MyDateTime
     Public Function PropertyInfo(ByVal ID As Integer, ByVal objCnn As MySqlConnection) As DataTable
         Dim SqlStr As String = ""
-        SqlStr = "SELECT * FROM Property WHERE ID=1"
+        SqlStr = "SELECT * FROM Property WHERE ID=" & ID.ToString
         Return objDB.List(SqlStr, objCnn)
     End Function
     Public Function PropertyValue(ByVal ProgramTypeID As Integer, ByVal PropertyID As Integer, ByVal KeyID As Integer, ByVal objCnn As MySqlConnection) As DataTable

@@ -63,7 +63,8 @@ Public Class DBInfo
             If Not Request.Form(objItemVal) Is Nothing And rs_TBLInfo.Item("Field") <> PrimaryKey Then
 
                 If rs_TBLInfo.Item("Type").IndexOf("datetime") >= 0 Then
-                    objItemVal_Str = Request.Form(objItemVal)
+                    objItemVal_Str = "'" + Request.Form(objItemVal).Replace("'", "''") + "'"
+                    objItemVal_Str = objItemVal_Str.Replace("\", "\\")
 
                 ElseIf rs_TBLInfo.Item("Type").IndexOf("tinyint(1)") >= 0 Then
 

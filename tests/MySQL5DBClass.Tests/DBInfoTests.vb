@@ -15,8 +15,8 @@ Public Class DBInfoTests
 
     <Fact>
     Sub AddUpdateQueryBuildsTheInsertWithTheNextKeyAndTheUpdate()
-        Dim form As New FormRequest("ID", "0", "Name", "O'Neil \ Co", "Note", "", "Qty", "1,234", "Price", "x", "Active", "on", "Since", "{ d '2026-03-05' }")
-        Assert.Equal("insert into FormTest (ID,Name,Note,Qty,Price,Active,Since,Deleted) values (4,'O''Neil \\ Co',NULL,1234,0,1,{ d '2026-03-05' },1)",
+        Dim form As New FormRequest("ID", "0", "Name", "O'Neil \ Co", "Note", "", "Qty", "1,234", "Price", "x", "Active", "on", "Since", "2026-03-05 10:00")
+        Assert.Equal("insert into FormTest (ID,Name,Note,Qty,Price,Active,Since,Deleted) values (4,'O''Neil \\ Co',NULL,1234,0,1,'2026-03-05 10:00',1)",
                      info.AddUpdateQuery("FormTest", "ID", form, {"Deleted", "1"}, "Add", cnn))
         Assert.Equal("update FormTest set Name='Tea',Active=0 where ID=1",
                      info.AddUpdateQuery("FormTest", "ID", New FormRequest("ID", "1", "Name", "Tea", "Active", "0"), {"", ""}, "Update", cnn))
@@ -32,10 +32,10 @@ Public Class DBInfoTests
 
     <Fact>
     Sub AddUpdateDBSavesWithoutATransaction()
-        Assert.Equal("Success", info.AddUpdateDB(New FormRequest("ID", "0", "Name", "Salt", "Price", "2.50"), {"", ""}, "FormTest", "ID", cnn))
+        Assert.Equal("Success", info.AddUpdateDB(New FormRequest("ID", "0", "Name", "Salt", "Price", "2.50", "Since", "2026-03-05"), {"", ""}, "FormTest", "ID", cnn))
         Assert.Equal("Success", info.AddUpdateDB(New FormRequest("ID", "3", "Name", "Oat Milk"), {"", ""}, "FormTest", "ID", cnn))
         Assert.Equal("Tea,Rice,Oat Milk,Salt", Col(db.List("SELECT Name FROM FormTest ORDER BY ID", cnn), "Name"))
-        Assert.Equal("2.50", Col(db.List("SELECT Price FROM FormTest WHERE ID = 4", cnn), "Price"))
+        Assert.Equal("2.50 2026-03-05", Col(db.List("SELECT CONCAT(Price, ' ', DATE(Since)) AS P FROM FormTest WHERE ID = 4", cnn), "P"))
     End Sub
 
     <Fact>

@@ -32,9 +32,9 @@ Public Class GlobalFunctionsTests
         Assert.Equal("", text.ArrangeTable(dt, "ID", "Name", "Shop", ",2,", 2))
         dt.Rows.Add(1, "A")
         dt.Rows.Add(2, "B")
-        dt.Rows.Add(3, "C")
+        dt.Rows.Add(3, "C & D")
         Dim cell = Function(id As Integer, check As String, name As String) "<td class=""text"" width=""50%""><input type=""Checkbox"" name=""Shop"" value=""" & id & """ " & check & ">" & name & "</td>"
-        Assert.Equal("<tr>" & cell(1, "", "A") & cell(2, "checked", "B") & "</tr><tr>" & cell(3, "checked", "C") & "<td class=""text"" width=""50%"">&nbsp;</td></tr>",
+        Assert.Equal("<tr>" & cell(1, "", "A") & cell(2, "checked", "B") & "</tr><tr>" & cell(3, "checked", "C &amp; D") & "<td class=""text"" width=""50%"">&nbsp;</td></tr>",
                      text.ArrangeTable(dt, "ID", "Name", "Shop", ",2,3,", 2))
     End Sub
 
