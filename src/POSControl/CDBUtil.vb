@@ -1,4 +1,4 @@
-Imports MySql.Data.Mysqlclient
+Imports MySql.Data.MySqlClient
 Imports System.Text
 Imports System.Configuration
 
@@ -91,13 +91,13 @@ Public Class CDBUtil
 
     End Function
 
-    Public Sub CloseConnection(ByVal cnn As MysqlConnection)
+    Public Sub CloseConnection(ByVal cnn As MySqlConnection)
         cnn.Close()
         cnn = Nothing
 
     End Sub
 
-    Public Function sqlExecute(ByVal query As String, ByVal cnn As MysqlConnection) As Integer
+    Public Function sqlExecute(ByVal query As String, ByVal cnn As MySqlConnection) As Integer
         Dim effected As Integer
         Dim cmd As New MySqlCommand(query, cnn)
         cmd.CommandTimeout = 0
@@ -121,7 +121,7 @@ Public Class CDBUtil
         End If
     End Function
 
-    Public Function sqlRetrive(ByVal query As String, ByVal cnn As MysqlConnection) As MySqlDataReader
+    Public Function sqlRetrive(ByVal query As String, ByVal cnn As MySqlConnection) As MySqlDataReader
         Dim ds As MySqlDataReader
         Dim cmd = New MySqlCommand(query, cnn)
         ds = cmd.ExecuteReader()
