@@ -51,7 +51,7 @@ Public Class MyDateTime
             End If
 
             Try
-                dateFormatEntry = CType(New System.DateTime(CInt(YearValue), CInt(MonthValue), CInt(DateValue), 0, 0, 0), Date)
+                dateFormatEntry = New System.DateTime(CInt(YearValue), CInt(MonthValue), CInt(DateValue), 0, 0, 0)
                 ymdDateValue = "{ d '" & YearValue & "-" & MonthValue & "-" & DateValue & "' }"
                 RtnDateValue = ymdDateValue
             Catch Ex As Exception

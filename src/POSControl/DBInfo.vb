@@ -120,7 +120,7 @@ Public Class DBInfo
         Dim SQLStr As String
         Dim ResultQuery(1) As String
 
-        ResultQuery = (GenerateSQL(Request, TableKey, TableName, Action, objCnn))
+        ResultQuery = GenerateSQL(Request, TableKey, TableName, Action, objCnn)
 
 
         Try
