@@ -142,14 +142,14 @@ Public Class FormatText
         'iAdjustCol for loop properly
         'iTdPercent for width percentage of td
         Dim i, CountRow, iAdjustCol, iTdPercent As Integer
-        Dim StringBuilder, CheckSelected As String
-        StringBuilder = ""
+        Dim TableHtml, CheckSelected As String
+        TableHtml = ""
 
         iTdPercent = 100 / NumCol
         If dtTable.Rows.Count > 0 Then
             For i = 0 To dtTable.Rows.Count - 1
                 If i Mod NumCol = 0 Then
-                    StringBuilder = StringBuilder & "<tr>"
+                    TableHtml = TableHtml & "<tr>"
                 End If
 
                 CheckSelected = "," & dtTable.Rows(i)(IDKey).ToString & ","
@@ -160,11 +160,11 @@ Public Class FormatText
                     CheckSelected = ""
                 End If
                 'add <td> end </td>
-                StringBuilder = StringBuilder & "<td class=""text"" width=""" & iTdPercent.ToString & "%"">"
-                StringBuilder = StringBuilder + (("<input type=""Checkbox"" name=""" & FormName & """ value=""" & System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(IDKey).ToString) & """ " & CheckSelected & ">") + System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(NameKey).ToString) + "</td>")
+                TableHtml = TableHtml & "<td class=""text"" width=""" & iTdPercent.ToString & "%"">"
+                TableHtml = TableHtml + (("<input type=""Checkbox"" name=""" & FormName & """ value=""" & System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(IDKey).ToString) & """ " & CheckSelected & ">") + System.Net.WebUtility.HtmlEncode(dtTable.Rows(i)(NameKey).ToString) + "</td>")
 
                 If i Mod NumCol = (NumCol - 1) Then
-                    StringBuilder = StringBuilder & "</tr>"
+                    TableHtml = TableHtml & "</tr>"
                 End If
             Next
             'finish loop and can be remain column
@@ -172,15 +172,15 @@ Public Class FormatText
             i = i - 1
             If iAdjustCol <> NumCol Then
                 For CountRow = 1 To iAdjustCol
-                    StringBuilder = StringBuilder & "<td class=""text"" width=""" & iTdPercent.ToString & "%"">&nbsp;</td>"
+                    TableHtml = TableHtml & "<td class=""text"" width=""" & iTdPercent.ToString & "%"">&nbsp;</td>"
                 Next
             End If
 
             If i Mod NumCol <> NumCol - 1 Then
-                StringBuilder = StringBuilder & "</tr>"
+                TableHtml = TableHtml & "</tr>"
             End If
 
-            Return StringBuilder
+            Return TableHtml
         Else
             Return ""
         End If
